@@ -73,7 +73,14 @@ Public Class Frm集計明細
         gintTanaDate = 0
     End Sub
 
-    Private Sub Frm集計明細_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    ''' <summary>
+    ''' Each time it is shown, the summary runs once the dialog is up, and the form closes.
+    ''' </summary>
+    Private Sub Frm集計明細_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        If Me.Visible Then Me.BeginInvoke(New MethodInvoker(AddressOf sub集計表示))
+    End Sub
+
+    Private Sub sub集計表示()
         Try
             Call sub集計実行()
         Finally

@@ -590,10 +590,11 @@ Public Class RptMT2171_Out
         End Select
 
         Fields("TENPO_KEY").Value = Format(drTAN("TENPO"), "####0")
-        ' In VB, comparing a String with Nothing is also True for an empty string, so a blank box
-        ' counts as unset. The code comes from the header as last formatted, not from drTAN. The
-        ' footer handlers key their store-total lookup on it.
-        If txtTENPO_CD.Text = Nothing Then
+        ' In VB, comparing a String with Nothing is also True for an empty string, so a blank header
+        ' code (the all-store header, or none formatted yet) counts as 99999. The code comes from the
+        ' header as last formatted, not from drTAN. The footer handlers key their store-total lookup
+        ' on it.
+        If lblH_TENPO_CD.Text = Nothing Then
             mintTenpo = 99999
         Else
             mintTenpo = CInt(lblH_TENPO_CD.Text)

@@ -307,14 +307,7 @@ Public Class ActiveReport
     ''' Binds the section's controls, raises Format and lays it out when it is visible.
     ''' </summary>
     Private Sub subSection(ByVal sec As Section, ByVal dicValues As Dictionary(Of String, Object))
-        For Each ctl As ARControl In sec.Controls
-            Dim box As TextBox = TryCast(ctl, TextBox)
-            If box IsNot Nothing AndAlso (box.SummaryType = SummaryType.SubTotal Or box.SummaryType = SummaryType.GrandTotal) Then
-                box.Text = Format(box.mdecSum, IIf(box.OutputFormat = "", "0", box.OutputFormat))
-            ElseIf ctl.DataField <> "" Then
-                ctl.Text = fncText(dicValues, ctl.DataField)
-            End If
-        Next
+        Call subBind(sec, dicValues)
         sec.RaiseFormat()
         If Not sec.Visible Or sec.Height <= 0 Then Exit Sub
         If mPage Is Nothing Then Call subPage_Start()
@@ -324,6 +317,17 @@ Public Class ActiveReport
         End If
         Call subDraw(sec)
         mPage.HasBody = True
+    End Sub
+
+    Private Sub subBind(ByVal sec As Section, ByVal dicValues As Dictionary(Of String, Object))
+        For Each ctl As ARControl In sec.Controls
+            Dim box As TextBox = TryCast(ctl, TextBox)
+            If box IsNot Nothing AndAlso (box.SummaryType = SummaryType.SubTotal Or box.SummaryType = SummaryType.GrandTotal) Then
+                box.Text = Format(box.mdecSum, IIf(box.OutputFormat = "", "0", box.OutputFormat))
+            ElseIf ctl.DataField <> "" Then
+                ctl.Text = fncText(dicValues, ctl.DataField)
+            End If
+        Next
     End Sub
 
     Private Function fncHeight(ByVal typ As Type) As Single
@@ -337,6 +341,7 @@ Public Class ActiveReport
         msngY = msngMargin
         Dim header As Section = Sections.OfType(Of PageHeader).FirstOrDefault()
         If header IsNot Nothing Then
+            Call subBind(header, Fields.Snapshot())
             header.RaiseFormat()
             If header.Visible Then Call subDraw(header)
         End If

@@ -42,7 +42,7 @@ Public Class Document
     Public Property FontName As String
 
     ''' <summary>
-    ''' Draws one page; sngScale is the number of Graphics units per inch.
+    ''' Draws one page on a Graphics in pixels; sngScale is the number of pixels per inch.
     ''' </summary>
     Public Sub RenderPage(ByVal g As Graphics, ByVal intPage As Integer, ByVal sngScale As Single, ByVal ptOrigin As PointF)
         For Each item As PageItem In Pages(intPage).Items
@@ -53,9 +53,11 @@ Public Class Document
                         g.FillRectangle(br, rect)
                     End Using
                 Case PageItemKind.Line
-                    g.DrawLine(Pens.Black, rect.Left, rect.Top, rect.Right, rect.Bottom)
+                    Using pn As New Pen(Color.Black, sngScale / 100)
+                        g.DrawLine(pn, rect.Left, rect.Top, rect.Right, rect.Bottom)
+                    End Using
                 Case Else
-                    Using fnt As New Font(FontName, item.FontSize, IIf(item.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point)
+                    Using fnt As New Font(FontName, item.FontSize * sngScale / 72, IIf(item.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel)
                         Using sf As New StringFormat(StringFormatFlags.NoWrap)
                             sf.Alignment = item.Alignment
                             sf.LineAlignment = StringAlignment.Center
@@ -78,7 +80,16 @@ Public Class Document
             pd.DefaultPageSettings.Landscape = PaperWidth > PaperHeight
             pd.PrintController = New StandardPrintController
             AddHandler pd.PrintPage, Sub(sender As Object, e As PrintPageEventArgs)
-                                         RenderPage(e.Graphics, intPage, 100, PointF.Empty)
+                                         ' Each page goes to the printer as a 200 dpi image of the page.
+                                         Using bmp As New Bitmap(CInt(PaperWidth * 200), CInt(PaperHeight * 200))
+                                             bmp.SetResolution(200, 200)
+                                             Using g As Graphics = Graphics.FromImage(bmp)
+                                                 g.Clear(Color.White)
+                                                 RenderPage(g, intPage, 200, PointF.Empty)
+                                             End Using
+                                             e.Graphics.PageUnit = GraphicsUnit.Inch
+                                             e.Graphics.DrawImage(bmp, 0.0F, 0.0F, PaperWidth, PaperHeight)
+                                         End Using
                                          intPage += 1
                                          e.HasMorePages = intPage < Pages.Count
                                      End Sub
