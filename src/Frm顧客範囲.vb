@@ -245,6 +245,8 @@ Public Class Frm顧客範囲
         If Not Fkey(intKey) Then Exit Sub
         If intKey = C_担当者 Then Call sub担当者変更()
         RaiseEvent Frm顧客範囲_Out(intKey)
+        ' Under Mono the keyboard focus does not come back by itself after a dialog of the key.
+        If Me.Visible AndAlso Me.ActiveControl IsNot Nothing Then Me.ActiveControl.Focus()
     End Sub
 
     ''' <summary>
