@@ -401,6 +401,7 @@ Public Class mFrmMT2171
 
             .gudtラジオボックス項目Data(1).mblnchkNm1_Chk = True
             .gudtラジオボックス項目Data(3).mblnchkNm1_Chk = True
+            Call subCommand_処理()
 
 
             .ShowDialog()
