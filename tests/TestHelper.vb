@@ -126,8 +126,8 @@ Public Module TestHelper
         host = New mFrmMT2171
         dlg = gFrm顧客範囲
         If afterLoad IsNot Nothing Then AddHandler host.Load, Sub() afterLoad()
-        ' As the program's start does under Mono: the host can close once the dialog has.
-        AddHandler dlg.FormClosed, Sub() host.Enabled = True
+        ' As the program's start does under Mono.
+        host.Enabled = True
         AddHandler dlg.Frm顧客範囲_ShownGo, Sub() dlg.BeginInvoke(New MethodInvoker(
             Sub()
                 Try

@@ -17,21 +17,16 @@ Namespace My
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
         Protected Overrides Sub OnCreateMainForm()
             Me.MainForm = Global.MT2171.mFrmMT2171
-            AddHandler gFrm顧客範囲.FormClosed, AddressOf subRange_Closed
+            ' Under Mono a disabled form ignores Close, so the host is enabled: the range dialog is
+            ' modal over it all the same.
+            Me.MainForm.Enabled = True
             AddHandler Me.MainForm.FormClosed, AddressOf subMain_Closed
         End Sub
 
         ''' <summary>
-        ''' Under Mono a disabled form ignores Close: the host is enabled once the range dialog has
-        ''' closed, so that its own Close after the dialog takes effect.
-        ''' </summary>
-        Private Sub subRange_Closed(ByVal sender As Object, ByVal e As Global.System.Windows.Forms.FormClosedEventArgs)
-            Me.MainForm.Enabled = True
-        End Sub
-
-        ''' <summary>
         ''' Under Mono the message loop does not end when the host is closed from inside the range
-        ''' dialog's key handler; the program ends once the host has closed and saved its settings.
+        ''' dialog's key handler, and a form closed in Load is still shown; the program ends once the
+        ''' host has closed and saved its settings.
         ''' </summary>
         Private Sub subMain_Closed(ByVal sender As Object, ByVal e As Global.System.Windows.Forms.FormClosedEventArgs)
             End
