@@ -125,15 +125,10 @@ Public Class ClsCommDB
     ''' Reads the first message numbered intFrom to intTo into mstrMsg_1. False when there is none.
     ''' </summary>
     Public Function FncGET_MSG(ByVal intFrom As Integer, ByVal intTo As Integer) As Boolean
-        mstrMsg_1 = ""
-        Using cmd As New NpgsqlCommand("SELECT MSG FROM MSGMF WHERE MSGNO BETWEEN @FROM AND @TO ORDER BY MSGNO", mcnnMate)
-            cmd.Parameters.AddWithValue("FROM", intFrom)
-            cmd.Parameters.AddWithValue("TO", intTo)
-            Dim objMsg As Object = cmd.ExecuteScalar()
-            If objMsg Is Nothing Then Return False
-            mstrMsg_1 = objMsg.ToString
-        End Using
-        Return True
+        Dim objMsg As Object = fncValue_Get(mcnnMate, "SELECT MSG FROM MSGMF WHERE MSGNO BETWEEN @FROM AND @TO ORDER BY MSGNO", _
+                                             "FROM", intFrom, "TO", intTo)
+        mstrMsg_1 = If(objMsg Is Nothing, "", objMsg.ToString)
+        Return objMsg IsNot Nothing
     End Function
 
     ''' <summary>

@@ -3,6 +3,26 @@ Option Explicit On
 Imports Npgsql
 
 ''' <summary>
+''' The one-value lookup of the masters and the common class.
+''' </summary>
+Public Module modMaster
+    ''' <summary>
+    ''' The first value of the SELECT, with its parameters given as name, value, name, value …;
+    ''' Nothing when there is no row.
+    ''' </summary>
+    Public Function fncValue_Get(ByVal cnn As NpgsqlConnection, ByVal strSQL As String, ParamArray objPara() As Object) As Object
+        Dim intI As Integer
+
+        Using cmd As New NpgsqlCommand(strSQL, cnn)
+            For intI = 0 To objPara.Length - 1 Step 2
+                cmd.Parameters.AddWithValue(CStr(objPara(intI)), objPara(intI + 1))
+            Next
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+End Module
+
+''' <summary>
 ''' 店舗マスター.
 ''' </summary>
 Public Class ClsTenpo
@@ -16,15 +36,10 @@ Public Class ClsTenpo
     ''' True and mstrTenpo_Name when the store is found.
     ''' </summary>
     Public Function fncTenpo_Check() As Boolean
-        mstrTenpo_Name = ""
-        Using cmd As New NpgsqlCommand("SELECT NAME FROM TENPO WHERE KAISYA = @KAISYA AND TENPO = @TENPO", mcnnMate)
-            cmd.Parameters.AddWithValue("KAISYA", mintKaisya)
-            cmd.Parameters.AddWithValue("TENPO", mintCd)
-            Dim objName As Object = cmd.ExecuteScalar()
-            If objName Is Nothing Then Return False
-            mstrTenpo_Name = objName.ToString
-        End Using
-        Return True
+        Dim objName As Object = fncValue_Get(mcnnMate, "SELECT NAME FROM TENPO WHERE KAISYA = @KAISYA AND TENPO = @TENPO", _
+                                             "KAISYA", mintKaisya, "TENPO", mintCd)
+        mstrTenpo_Name = If(objName Is Nothing, "", objName.ToString)
+        Return objName IsNot Nothing
     End Function
 End Class
 
@@ -66,15 +81,10 @@ Public Class ClsTanto
     ''' True and mstrTanto_Name when the staff number is found.
     ''' </summary>
     Public Function fncTanto_Check() As Boolean
-        mstrTanto_Name = ""
-        Using cmd As New NpgsqlCommand("SELECT NAME FROM TANTO WHERE KAISYA = @KAISYA AND TANTO = @TANTO", mcnnMate)
-            cmd.Parameters.AddWithValue("KAISYA", mintKaisya)
-            cmd.Parameters.AddWithValue("TANTO", mlngCd)
-            Dim objName As Object = cmd.ExecuteScalar()
-            If objName Is Nothing Then Return False
-            mstrTanto_Name = objName.ToString
-        End Using
-        Return True
+        Dim objName As Object = fncValue_Get(mcnnMate, "SELECT NAME FROM TANTO WHERE KAISYA = @KAISYA AND TANTO = @TANTO", _
+                                             "KAISYA", mintKaisya, "TANTO", mlngCd)
+        mstrTanto_Name = If(objName Is Nothing, "", objName.ToString)
+        Return objName IsNot Nothing
     End Function
 End Class
 
@@ -131,15 +141,10 @@ Public Class ClsKmf
     ''' True and mstrKmf_Name when the customer is found.
     ''' </summary>
     Public Function fncKmf_Check() As Boolean
-        mstrKmf_Name = ""
-        Using cmd As New NpgsqlCommand("SELECT NAME FROM KMF WHERE KAISYA = @KAISYA AND KYAKU = @KYAKU", mcnnMate)
-            cmd.Parameters.AddWithValue("KAISYA", mintKaisya)
-            cmd.Parameters.AddWithValue("KYAKU", mlngCd)
-            Dim objName As Object = cmd.ExecuteScalar()
-            If objName Is Nothing Then Return False
-            mstrKmf_Name = objName.ToString
-        End Using
-        Return True
+        Dim objName As Object = fncValue_Get(mcnnMate, "SELECT NAME FROM KMF WHERE KAISYA = @KAISYA AND KYAKU = @KYAKU", _
+                                             "KAISYA", mintKaisya, "KYAKU", mlngCd)
+        mstrKmf_Name = If(objName Is Nothing, "", objName.ToString)
+        Return objName IsNot Nothing
     End Function
 
     ''' <summary>
@@ -238,16 +243,10 @@ Public Class ClsEigyo
     ''' The weather name of the store's business day. False when the day is not found.
     ''' </summary>
     Public Function Fnc日付_３天気名称() As Boolean
-        mstrTENKINM1 = ""
-        Using cmd As New NpgsqlCommand("SELECT TENKINM FROM EIGYO WHERE KAISYA = @KAISYA AND TENPO = @TENPO AND YMD = @YMD", mcnnMate)
-            cmd.Parameters.AddWithValue("KAISYA", mintKAISYA)
-            cmd.Parameters.AddWithValue("TENPO", mintTENPO)
-            cmd.Parameters.AddWithValue("YMD", mintYMD)
-            Dim objName As Object = cmd.ExecuteScalar()
-            If objName Is Nothing Then Return False
-            mstrTENKINM1 = objName.ToString
-        End Using
-        Return True
+        Dim objName As Object = fncValue_Get(mcnnMate, "SELECT TENKINM FROM EIGYO WHERE KAISYA = @KAISYA AND TENPO = @TENPO AND YMD = @YMD", _
+                                             "KAISYA", mintKAISYA, "TENPO", mintTENPO, "YMD", mintYMD)
+        mstrTENKINM1 = If(objName Is Nothing, "", objName.ToString)
+        Return objName IsNot Nothing
     End Function
 End Class
 
