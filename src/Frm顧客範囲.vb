@@ -11,7 +11,7 @@ Public Class Frm顧客範囲
     Public Event Frm顧客範囲_Out(ByVal e As Integer)
     Public Event Frm顧客範囲_ShownGo()
 
-    Public WithEvents CntHP As New CntHP
+    Public CntHP As New CntHP
     Public WithEvents CntFP As New CntFP
 
     Public txt店舗From As New NnsTextBox.NnsTextBox, txt店舗To As New NnsTextBox.NnsTextBox
@@ -187,7 +187,6 @@ Public Class Frm顧客範囲
         btnBox.Visible = blnFlag
         btnBox.Text = Trim(strName)
         btnBox.SetBounds(intX, intY, 140, 22)
-        btnBox.TabStop = True
         If TypeOf btnBox Is CheckBox Then
             CType(btnBox, CheckBox).Checked = blnChk
         ElseIf blnChk Then

@@ -30,7 +30,7 @@ Public Class mFrmRptPrint
                 Viewer1.Document = rpt.Document
             Case 2
                 If Len(Trim(gstrPrinterNm)) > 0 Then rpt.Document.Printer.PrinterName = gstrPrinterNm
-                rpt.Document.Print(False, False)
+                rpt.Document.Print()
                 Me.Close()
             Case 3
                 Dim pdf As New DataDynamics.ActiveReports.Export.Pdf.PdfExport

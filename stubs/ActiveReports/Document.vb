@@ -71,7 +71,7 @@ Public Class Document
     ''' <summary>
     ''' Prints every page on Printer.PrinterName (blank: the default printer).
     ''' </summary>
-    Public Sub Print(ByVal showPrintDialog As Boolean, ByVal showStatusDialog As Boolean)
+    Public Sub Print()
         Dim intPage As Integer = 0
 
         Using pd As New PrintDocument
