@@ -242,8 +242,9 @@ Public Class Frm顧客範囲
 
     Private Sub subFunc(ByVal intKey As Integer)
         If Not Fkey(intKey) Then Exit Sub
-        If intKey = C_担当者 Then Call sub担当者変更()
         RaiseEvent Frm顧客範囲_Out(intKey)
+        ' The staff change runs after the host, which clears the message line for every key.
+        If intKey = C_担当者 Then Call sub担当者変更()
         ' Under Mono the keyboard focus does not come back by itself after a dialog of the key.
         If Me.Visible AndAlso Me.ActiveControl IsNot Nothing Then Me.ActiveControl.Focus()
     End Sub

@@ -191,7 +191,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub ShiftF1_ChangesTheStaff_AndF1SavesIt()
-        Dim strHeader(1) As String
+        Dim strHeader(1), strMsg(1) As String
 
         Exec("INSERT INTO TANTO VALUES (@p0, 25, '佐藤')", C_KAISYA)
         Answers.Enqueue("77")
@@ -199,10 +199,13 @@ Public Class JobTests
         Dim udtIni As ClsCommDB.XmlData = RunHost(Sub(dlg)
                                                       Press(dlg, 13)
                                                       strHeader(0) = dlg.CntHP.mcntHP_NAME(8)
+                                                      strMsg(0) = dlg.CntFP.mcntFPstrMsg
                                                       Press(dlg, 13)
                                                       strHeader(1) = dlg.CntHP.mcntHP_NAME(8)
+                                                      strMsg(1) = dlg.CntFP.mcntFPstrMsg
                                                   End Sub)
         Assert.Equal({"00001", "00025"}, strHeader)
+        Assert.Equal({"入力状態に誤りが有ります。", "佐藤"}, strMsg)
         Assert.Equal("00025", udtIni.Xml担当者)
         Assert.Equal("0", udtIni.Xml担当Level)
     End Sub
