@@ -218,6 +218,15 @@ Public Class Frm顧客範囲
     End Sub
 
     ''' <summary>
+    ''' Under Mono the dialogs that the keys showed keep this form as their owner, and their
+    ''' finalizers lay it out again when the program ends, after its fonts are freed: a closed range
+    ''' dialog is laid out no more.
+    ''' </summary>
+    Private Sub Frm顧客範囲_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        Me.SuspendLayout()
+    End Sub
+
+    ''' <summary>
     ''' Enables the function key buttons as Fkey says.
     ''' </summary>
     Public Sub subFkey_Function()
