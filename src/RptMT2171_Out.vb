@@ -563,6 +563,11 @@ Public Class RptMT2171_Out
 
         iRow = 0
 
+        ' The footers formatted after this fetch close the group of the row fetched before it, and
+        ' at the end of the data the group of the last row. Their store-total lookup is keyed on
+        ' that row's store, 99999 for the all-store rows.
+        If mintI > 0 Then mintTenpo = CInt(gdtbMain.Rows(mintI - 1)("TENPO"))
+
         ' mintI only moves forward at the end of a completed fetch, so each row is read exactly
         ' once.
         If mintI > mintDitailMax - 1 Then
@@ -590,15 +595,6 @@ Public Class RptMT2171_Out
         End Select
 
         Fields("TENPO_KEY").Value = Format(drTAN("TENPO"), "####0")
-        ' In VB, comparing a String with Nothing is also True for an empty string, so a blank header
-        ' code (the all-store header, or none formatted yet) counts as 99999. The code comes from the
-        ' header as last formatted, not from drTAN. The footer handlers key their store-total lookup
-        ' on it.
-        If lblH_TENPO_CD.Text = Nothing Then
-            mintTenpo = 99999
-        Else
-            mintTenpo = CInt(lblH_TENPO_CD.Text)
-        End If
 
         ' 99999 marks the all-store total row: both codes are blank and both names read 店舗合計. The
         ' blank header code also makes GrpHTenpo_Format skip the weather lookup.
@@ -928,9 +924,13 @@ Public Class RptMT2171_Out
         Next
 
         '値があれば表示。
+        intCntFrom = 0
         For intCnt = 1 To 14
 
             With gFrm顧客範囲
+                ' The items are taken in the first pass's order, so an item that is on holds the
+                ' next filled slot.
+                If .gudt項目Data(intCnt).mintFlag = 1 Then intCntFrom = intCntFrom + 1
                 ' The label set is chosen by mintIndex here, not by the loop position used in the
                 ' first pass.
                 Select Case .gudt項目Data(intCnt).mintIndex
@@ -942,13 +942,13 @@ Public Class RptMT2171_Out
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl1Kara.Visible = True
                                 Me.lbl1To.Visible = True
-                                Me.lbl1To.Text = udtFromTo(1).strTo
+                                Me.lbl1To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl1.Visible = True
                             Me.lbl1From.Visible = True
                             ' Asterisks are removed from the item name before printing.
                             Me.lbl1.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl1From.Text = udtFromTo(1).strFrom
+                            Me.lbl1From.Text = udtFromTo(intCntFrom).strFrom
 
                         End If
                     Case 3
@@ -956,60 +956,60 @@ Public Class RptMT2171_Out
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl2Kara.Visible = True
                                 Me.lbl2To.Visible = True
-                                Me.lbl2To.Text = udtFromTo(2).strTo
+                                Me.lbl2To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl2.Visible = True
                             Me.lbl2From.Visible = True
                             Me.lbl2.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl2From.Text = udtFromTo(2).strFrom
+                            Me.lbl2From.Text = udtFromTo(intCntFrom).strFrom
                         End If
                     Case 4
                         If .gudt項目Data(intCnt).mintFlag = 1 Then
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl3Kara.Visible = True
                                 Me.lbl3To.Visible = True
-                                Me.lbl3To.Text = udtFromTo(4).strTo
+                                Me.lbl3To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl3.Visible = True
                             Me.lbl3From.Visible = True
                             Me.lbl3.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl3From.Text = udtFromTo(4).strFrom
+                            Me.lbl3From.Text = udtFromTo(intCntFrom).strFrom
                         End If
                     Case 5
                         If .gudt項目Data(intCnt).mintFlag = 1 Then
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl4Kara.Visible = True
                                 Me.lbl4To.Visible = True
-                                Me.lbl4To.Text = udtFromTo(5).strTo
+                                Me.lbl4To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl4.Visible = True
                             Me.lbl4From.Visible = True
                             Me.lbl4.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl4From.Text = udtFromTo(5).strFrom
+                            Me.lbl4From.Text = udtFromTo(intCntFrom).strFrom
                         End If
                     Case 6
                         If .gudt項目Data(intCnt).mintFlag = 1 Then
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl5Kara.Visible = True
                                 Me.lbl5To.Visible = True
-                                Me.lbl5To.Text = udtFromTo(6).strTo
+                                Me.lbl5To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl5.Visible = True
                             Me.lbl5From.Visible = True
                             Me.lbl5.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl5From.Text = udtFromTo(6).strFrom
+                            Me.lbl5From.Text = udtFromTo(intCntFrom).strFrom
                         End If
                     Case 7
                         If .gudt項目Data(intCnt).mintFlag = 1 Then
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl6Kara.Visible = True
                                 Me.lbl6To.Visible = True
-                                Me.lbl6To.Text = udtFromTo(7).strTo
+                                Me.lbl6To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl6.Visible = True
                             Me.lbl6From.Visible = True
                             Me.lbl6.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl6From.Text = udtFromTo(7).strFrom
+                            Me.lbl6From.Text = udtFromTo(intCntFrom).strFrom
                         End If
 
                     Case 8
@@ -1017,12 +1017,12 @@ Public Class RptMT2171_Out
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl7Kara.Visible = True
                                 Me.lbl7To.Visible = True
-                                Me.lbl7To.Text = udtFromTo(8).strTo
+                                Me.lbl7To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl7.Visible = True
                             Me.lbl7From.Visible = True
                             Me.lbl7.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl7From.Text = udtFromTo(8).strFrom
+                            Me.lbl7From.Text = udtFromTo(intCntFrom).strFrom
                         End If
 
                     Case 9
@@ -1030,36 +1030,36 @@ Public Class RptMT2171_Out
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl8Kara.Visible = True
                                 Me.lbl8To.Visible = True
-                                Me.lbl8To.Text = udtFromTo(10).strTo
+                                Me.lbl8To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl8.Visible = True
                             Me.lbl8From.Visible = True
                             Me.lbl8.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl8From.Text = udtFromTo(10).strFrom
+                            Me.lbl8From.Text = udtFromTo(intCntFrom).strFrom
                         End If
                     Case 10
                         If .gudt項目Data(intCnt).mintFlag = 1 Then
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl9Kara.Visible = True
                                 Me.lbl9To.Visible = True
-                                Me.lbl9To.Text = udtFromTo(3).strTo
+                                Me.lbl9To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl9.Visible = True
                             Me.lbl9From.Visible = True
                             Me.lbl9.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl9From.Text = udtFromTo(3).strFrom
+                            Me.lbl9From.Text = udtFromTo(intCntFrom).strFrom
                         End If
                     Case 11
                         If .gudt項目Data(intCnt).mintFlag = 1 Then
                             If .gudt項目Data(intCnt).mintToTxtFlag = 1 Then
                                 Me.lbl10Kara.Visible = True
                                 Me.lbl10To.Visible = True
-                                Me.lbl10To.Text = udtFromTo(9).strTo
+                                Me.lbl10To.Text = udtFromTo(intCntFrom).strTo
                             End If
                             Me.lbl10.Visible = True
                             Me.lbl10From.Visible = True
                             Me.lbl10.Text = Replace(gFrm顧客範囲.gudt項目Data(intCnt).mstrName, "*", "")
-                            Me.lbl10From.Text = udtFromTo(9).strFrom
+                            Me.lbl10From.Text = udtFromTo(intCntFrom).strFrom
                         End If
                 End Select
             End With

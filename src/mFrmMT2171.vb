@@ -1597,6 +1597,7 @@ Public Class mFrmMT2171
 
                     objMatFrm = New FrmMT2171_設定()
                     objMatFrm.ShowDialog()
+                    objMatFrm.Dispose()
                     objMatFrm = Nothing
 
                     .CntFP.cntsubFP_Disp(1)
@@ -1618,6 +1619,7 @@ Public Class mFrmMT2171
                             ' immediate printing, 3 after a PDF file is chosen.
                             gintPrintType = 1
                             objPrintFrm.ShowDialog()
+                            objPrintFrm.Dispose()
                             objPrintFrm = Nothing
                         End If
                     End If
@@ -1642,6 +1644,7 @@ Public Class mFrmMT2171
                             gintPrintType = 2
 
                             objPrintFrm.ShowDialog()
+                            objPrintFrm.Dispose()
                             objPrintFrm = Nothing
                             '印刷処理を終了しました。
                             With gobjCommDB
@@ -1675,6 +1678,7 @@ Public Class mFrmMT2171
                             If intRet = 0 Then
                                 gintPrintType = 3
                                 objPrintFrm.ShowDialog()
+                                objPrintFrm.Dispose()
                                 objPrintFrm = Nothing
                             End If
                         Else

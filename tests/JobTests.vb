@@ -58,26 +58,38 @@ Public Class JobTests
         udtXml.Xml地区 = udtXml.Xml地区.Replace(",0001,022,", ",0000,022,")
         udtXml.Xml順位 = udtXml.Xml順位.Replace("0000000009999", "0000000000050")
         WriteDefinition(udtXml)
+        AddSales()
         RunHost(Sub(dlg)
                     strTitle = dlg.CntHP.mcntHP_NAME(0)
                     blnChiku = dlg.txt地区From.Visible
                     strTo = dlg.txt順位To.Text
+                    Press(BaseDate(dlg), 5)
                 End Sub)
         Assert.Equal("テスト一覧表", strTitle)
         Assert.False(blnChiku)
         Assert.Equal("50", strTo)
+        ' The report's search conditions follow the items that are on.
+        Dim doc As DataDynamics.ActiveReports.Document = Previews.Single()
+        Dim strLine As List(Of String) = LineOf(doc, 0, doc.Pages(0).Items.First(Function(i) i.Text.Trim() = "順位 :").Text)
+        Assert.Equal({"ランク :", "0", "～", "99", "順位 :", "0", "～", "50"}, strLine.Select(Function(t) t.Trim()).Take(8).ToArray())
     End Sub
 
     <Fact>
     Public Sub F5_PreviewShowsOnePagePerStoreWithTotals()
         AddSales()
-        RunHost(Sub(dlg) Press(BaseDate(dlg), 5))
-        Dim doc As DataDynamics.ActiveReports.Document = Previews.Single()
+        RunHost(Sub(dlg)
+                    Press(BaseDate(dlg), 5)
+                    dlg.chk1_2.Checked = False
+                    Press(dlg, 5)
+                End Sub)
+        Dim doc As DataDynamics.ActiveReports.Document = Previews(0)
         Assert.Equal(3, doc.Pages.Count)
         Assert.Equal({"1001", "青木一郎", "3", "2,000", "40.00%", "200.00%", "4", "3,000", "50.00%", "200.00%", "5", "3,200", "51.61%", "213.33%"}, LineOf(doc, 0, "青木一郎"))
         Assert.Equal({"1", "本店", "計", "6", "5,000", "100.00%", "500.00%", "7", "6,000", "100.00%", "400.00%", "8", "6,200", "100.00%", "269.57%"}, LineOf(doc, 0, "計"))
         Assert.Equal({"", "店舗合計", "計", "7", "7,000", "100.00%", "700.00%", "8", "8,000", "100.00%", "533.33%", "9", "8,200", "100.00%", "356.52%"}, LineOf(doc, 2, "計"))
         Assert.Equal({"1", "頁中", "1", "頁"}, LineOf(doc, 1, "頁中").Skip(3).ToArray())
+        ' Without the all-store rows the last store's footer is the report's last section.
+        Assert.Equal({"2", "駅前店", "計", "1", "2,000", "100.00%"}, LineOf(Previews(1), 1, "計").Take(6).ToArray())
     End Sub
 
     <Fact>
