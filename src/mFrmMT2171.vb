@@ -261,7 +261,7 @@ Public Class mFrmMT2171
 
         '-- 店舗コードが指定されている場合、店舗Fromの値を無効にする --'
         If gintIni処理店舗 <> 99999 Then
-            gFrm顧客範囲.gudt項目Data(1).mintToTxtFlag = 0
+            gFrm顧客範囲.gudt項目Data(C_店舗).mintToTxtFlag = 0
             gFrm顧客範囲.txt日付From.SelectAll()
         End If
 
@@ -312,17 +312,17 @@ Public Class mFrmMT2171
 
             .CntFP.mcntFP_Init()
             .CntFP.mcntFPintF_FUNC(0) = True
-            .CntFP.mcntFPintF_FUNC(1) = True
-            .CntFP.mcntFPstrL_NAME(1) = "F1"
-            .CntFP.mcntFPstrB_NAME(1) = "終了"
-            .CntFP.mcntFPcolBColor(1) = Color.LightCoral
-            .CntFP.mcntFPcolFColor(1) = Color.Black
+            .CntFP.mcntFPintF_FUNC(C_F終了) = True
+            .CntFP.mcntFPstrL_NAME(C_F終了) = "F1"
+            .CntFP.mcntFPstrB_NAME(C_F終了) = "終了"
+            .CntFP.mcntFPcolBColor(C_F終了) = Color.LightCoral
+            .CntFP.mcntFPcolFColor(C_F終了) = Color.Black
 
-            .CntFP.mcntFPintF_FUNC(3) = False
-            .CntFP.mcntFPstrL_NAME(3) = "F3"
-            .CntFP.mcntFPstrB_NAME(3) = "中止"
-            .CntFP.mcntFPcolBColor(3) = Color.LightPink
-            .CntFP.mcntFPcolFColor(3) = Color.Red
+            .CntFP.mcntFPintF_FUNC(C_F中止) = False
+            .CntFP.mcntFPstrL_NAME(C_F中止) = "F3"
+            .CntFP.mcntFPstrB_NAME(C_F中止) = "中止"
+            .CntFP.mcntFPcolBColor(C_F中止) = Color.LightPink
+            .CntFP.mcntFPcolFColor(C_F中止) = Color.Red
 
 
             .CntFP.mcntFPintF_FUNC(C_F印刷) = True
@@ -379,12 +379,12 @@ Public Class mFrmMT2171
 
             ' These settings override the copied flags, so the listed keys are enabled even where
             ' CntFP marked them off.
-            .Fkey(1) = True
-            .Fkey(3) = True
-            .Fkey(5) = True
-            .Fkey(6) = True
-            .Fkey(7) = True
-            .Fkey(8) = True
+            .Fkey(C_F終了) = True
+            .Fkey(C_F中止) = True
+            .Fkey(C_F印刷) = True
+            .Fkey(C_F即印刷) = True
+            .Fkey(C_FＰＤＦ) = True
+            .Fkey(C_FＣＳＶ) = True
             .Fkey(C_F担当) = True
             .Fkey(C_F設定) = True
             .subFkey_Function()
@@ -392,15 +392,15 @@ Public Class mFrmMT2171
             ' When all stores are processed (99999), both per-store and all-store output start
             ' checked. With one fixed store, only per-store output starts checked.
             If gintIni処理店舗 = 99999 Then
-                .gudtチェックボックス項目Data(1).mblnchkNm1_Chk = True
-                .gudtチェックボックス項目Data(1).mblnchkNm2_Chk = True
+                .gudtチェックボックス項目Data(C_チェック1).mblnchkNm1_Chk = True
+                .gudtチェックボックス項目Data(C_チェック1).mblnchkNm2_Chk = True
             Else
-                .gudtチェックボックス項目Data(1).mblnchkNm1_Chk = True
-                .gudtチェックボックス項目Data(1).mblnchkNm2_Chk = False
+                .gudtチェックボックス項目Data(C_チェック1).mblnchkNm1_Chk = True
+                .gudtチェックボックス項目Data(C_チェック1).mblnchkNm2_Chk = False
             End If
 
-            .gudtラジオボックス項目Data(1).mblnchkNm1_Chk = True
-            .gudtラジオボックス項目Data(3).mblnchkNm1_Chk = True
+            .gudtラジオボックス項目Data(C_ラジオ1).mblnchkNm1_Chk = True
+            .gudtラジオボックス項目Data(C_ラジオ3).mblnchkNm1_Chk = True
             Call subCommand_処理()
 
 
@@ -420,31 +420,31 @@ Public Class mFrmMT2171
     Private Sub subCommand_処理()
         With gFrm顧客範囲
 
-            If .gudtラジオボックス項目Data(2).mintFlag = 1 Then
+            If .gudtラジオボックス項目Data(C_ラジオ2).mintFlag = 1 Then
 
                 If gudtCommandData(1).mstrConnand = vbNullString Then
-                    .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                    .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                 ElseIf Not IsNumeric(gudtCommandData(1).mstrConnand) Then
-                    .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                    .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                 ElseIf CInt(gudtCommandData(1).mstrConnand) = 0 Then
-                    .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                    .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                 Else
                     Select Case CInt(gudtCommandData(1).mstrConnand)
 
                         Case 1
-                            .gudtラジオボックス項目Data(2).mblnchkNm1_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm1_Chk = True
                         Case 2
-                            .gudtラジオボックス項目Data(2).mblnchkNm2_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm2_Chk = True
                         Case 3
-                            .gudtラジオボックス項目Data(2).mblnchkNm3_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm3_Chk = True
                         Case 4
-                            .gudtラジオボックス項目Data(2).mblnchkNm4_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm4_Chk = True
                         Case 5
-                            .gudtラジオボックス項目Data(2).mblnchkNm5_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm5_Chk = True
                         Case 6
-                            .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                         Case Else
-                            .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
+                            .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                     End Select
                 End If
             End If
