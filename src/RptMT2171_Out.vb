@@ -555,13 +555,9 @@ Public Class RptMT2171_Out
     ''' </summary>
     Private Sub RptMT2171_Out2_FetchData(ByVal sender As Object, ByVal eArgs As DataDynamics.ActiveReports.ActiveReport.FetchEventArgs) Handles MyBase.FetchData
 
-        Dim iCol As Integer = gdtbMain.Columns.Count
-        Dim iRow As Integer
         Dim buf(0) As Object
         Dim drTAN As DataRow
         Dim drFind As DataRow
-
-        iRow = 0
 
         ' The footers formatted after this fetch close the group of the row fetched before it, and
         ' at the end of the data the group of the last row. Their store-total lookup is keyed on
@@ -623,14 +619,12 @@ Public Class RptMT2171_Out
                 Fields("ZIPCD_CD").Value = Mid(drTAN("ZIPCD").ToString, 1, 3) & "-" & Mid(drTAN("ZIPCD").ToString, 4, 4)
                 '郵便番号名を取得する
                 ReDim gobjZipmf.mudtZIPMF(0)
-                Dim r As Boolean
                 With gobjZipmf
                     '郵便番号をセット
                     .mudtZIPMF(0).mintCD = drTAN("ZIPCD")
-                    r = gobjZipmf.fnc郵便番号_get
                     ' If the lookup fails, the name comes from message 87. If that message cannot
                     ' be read either, ZIPCD_NM is not assigned and keeps the previous row's value.
-                    If r = True Then
+                    If .fnc郵便番号_get = True Then
                         Fields("ZIPCD_NM").Value = RTrim(.mudtZIPMF(0).mstrNM1 & .mudtZIPMF(0).mstrNM2)
                     Else
                         With gobjCommDB

@@ -460,8 +460,6 @@ Public Class mFrmMT2171
     ''' </summary>
     Private Sub subXml_画面定義_Read()
 
-        Dim strData() As String
-
         mstrXml画面定義_File = gstrAPL_PATH & mstr画面定義_File
 
         If System.IO.File.Exists(mstrXml画面定義_File) Then
@@ -819,7 +817,6 @@ Public Class mFrmMT2171
     ''' be opened.
     ''' </summary>
     Private Sub subＣＳＶ書出処理()
-        Dim strCSV_Write_File_Name As String
         Dim intCSV_Write_Status As Integer
 
         With gobjCommDB
@@ -846,7 +843,6 @@ Public Class mFrmMT2171
         gobjCommDB.pfcCSV_Write_Main()
 
         '戻り値取得
-        strCSV_Write_File_Name = gobjCommDB.mstrCSV_Write_File_Name
         intCSV_Write_Status = gobjCommDB.mintCSV_Write_Status
 
         '戻り値による処理
@@ -952,12 +948,8 @@ Public Class mFrmMT2171
     ''' </summary>
     Private Function fncCSV_Write_Item() As Boolean
         '
-        Dim strString, strString2 As String
-        Dim intColumnsCount As Integer = gdtbMain.Columns.Count
+        Dim strString As String
         Dim i As Integer = 0
-        Dim objWork(0) As Object, objData() As Object, objData2() As Object
-        ReDim objData(0)
-        ReDim objData2(0)
         Dim objKeys(0) As Object
         Dim rowFind As DataRow
 
@@ -978,7 +970,7 @@ Public Class mFrmMT2171
                 strString = strString & "店舗合計,"
             Else
                 strString = strString & rowData("TENPO").ToString & ","
-                strString = strString & gFnc店舗名称取得((CInt(rowData("TENPO")))) & ","
+                strString = strString & gFnc店舗名称取得(CInt(rowData("TENPO"))) & ","
             End If
 
             strString = strString & rowData("KYAKU").ToString & ","
@@ -1078,7 +1070,6 @@ Public Class mFrmMT2171
     ''' </summary>
     Private Sub subMainDataTable_Set()
         Dim colPrimary(1) As DataColumn, colPrimary2(2) As DataColumn
-        Dim dtcData As DataTable
         gdtbMain.Reset()
         gdtbMain.Clear()
 
@@ -1724,7 +1715,6 @@ Public Class mFrmMT2171
     ''' no rows.
     ''' </summary>
     Private Function fnc実行条件チェック() As Boolean
-        Dim strMessage() As String
 
         fnc実行条件チェック = True
 
@@ -1935,7 +1925,6 @@ Public Class mFrmMT2171
     ''' only on 0. The dialog always starts in the configured PDF folder.
     ''' </summary>
     Private Function subPDFFile_Out() As Integer
-        Dim strCSV_Write_File_Name As String
         Dim intCSV_Write_Status As Integer
 
         gobjCommDB.mstrCSV_Write_Title = Replace(Replace(gHeaderTitle, "　", ""), " ", "") & "ＰＤＦ書出し"
@@ -1951,9 +1940,6 @@ Public Class mFrmMT2171
         gobjCommDB.pfcCSV_Write_Main()
 
         '戻り値取得
-        strCSV_Write_File_Name = gobjCommDB.mstrCSV_Write_File_Name
-
-
         intCSV_Write_Status = gobjCommDB.mintCSV_Write_Status
 
         '戻り値による処理
