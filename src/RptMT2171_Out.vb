@@ -553,7 +553,7 @@ Public Class RptMT2171_Out
     ''' and EOF = True ends the data. With an empty gdtbMain the first call ends it and no detail
     ''' row is printed.
     ''' </summary>
-    Private Sub RptMT2171_Out2_FetchData(ByVal sender As Object, ByVal eArgs As DataDynamics.ActiveReports.ActiveReport.FetchEventArgs) Handles MyBase.FetchData
+    Private Sub RptMT2171_Out_FetchData(ByVal sender As Object, ByVal eArgs As DataDynamics.ActiveReports.ActiveReport.FetchEventArgs) Handles MyBase.FetchData
 
         Dim buf(0) As Object
         Dim drTAN As DataRow

@@ -1664,7 +1664,7 @@ Public Class mFrmMT2171
                             End With
                             gFrm顧客範囲.CntFP.cntsubFP_Disp(5)
 
-                            intRet = subPDFFile_Out()
+                            intRet = fncPDFFile_Out()
                             ' The print form runs only when a PDF file was chosen (status 0).
                             If intRet = 0 Then
                                 gintPrintType = 3
@@ -1924,7 +1924,7 @@ Public Class mFrmMT2171
     ''' Asks for the PDF file name and returns the dialog status. The caller shows the print form
     ''' only on 0. The dialog always starts in the configured PDF folder.
     ''' </summary>
-    Private Function subPDFFile_Out() As Integer
+    Private Function fncPDFFile_Out() As Integer
         Dim intCSV_Write_Status As Integer
 
         gobjCommDB.mstrCSV_Write_Title = Replace(Replace(gHeaderTitle, "　", ""), " ", "") & "ＰＤＦ書出し"
@@ -1970,7 +1970,7 @@ Public Class mFrmMT2171
                 End With
                 gFrm顧客範囲.CntFP.cntsubFP_Disp(5)
         End Select
-        subPDFFile_Out = intCSV_Write_Status
+        fncPDFFile_Out = intCSV_Write_Status
         '
     End Function
 
